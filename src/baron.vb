@@ -445,7 +445,7 @@ err_handler:
         Return False
     End Function
     Function fMyVersion() As String
-        Dim vDLLfilename As String = My.Application.Info.DirectoryPath & "\SydeVik.dll"
+        Dim vDLLfilename As String = My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar & "SydeVik.dll"
         Dim vTimeDLL As Date = FileDateTime(vDLLfilename)
         sVersionDate = vTimeDLL.ToString("s", System.Globalization.CultureInfo.CreateSpecificCulture("en-US"))
         ' The "s" pattern ends in ":ss", so dropping three characters keeps the time to the
