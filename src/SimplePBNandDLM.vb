@@ -105,6 +105,7 @@ L0:
         ' element starts with the board number, the "=", the 26 code letters and the checksum.
         sPBNarray = Split(sFullData, vbCrLf & "Board")
         iDealCountInFileDLM = sPBNarray.GetUpperBound(0)
+        iDealCountInFile = iDealCountInFileDLM
         sMessageToUser = " another reset reset arrays " & iDealCountInFileDLM.ToString
 
         bOK = fReSetArrays(iDealCountInFileDLM)

@@ -21,6 +21,20 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub DlmOfThreeBoardsConvertsJustThoseBoards()
+        Dim sFolder As String = NewFolder()
+        Dim sFile As String = Path.Combine(sFolder, "deals.dlm")
+        File.WriteAllText(sFile, "[DOCUMENT]" & vbCrLf & "To board=3" & vbCrLf & "Board 01=kcmpmihjoifbngmpgimbhikfme001" & vbCrLf &
+                          "Board 02=fohefedllaejlikpblhfcoacdl023" & vbCrLf & "Board 03=gikcdmihndkgbindefghmdoelh001" & vbCrLf & "[STARTUP]" & vbCrLf)
+        Assert.True(ConvertFile(sFile))
+        Assert.Empty(Titles)
+        Assert.Equal(Deals, PbnDeals(Path.Combine(sFolder, "deals.pbn")))
+        Assert.Equal(2 + 3 * 772, New FileInfo(Path.Combine(sFolder, "deals.ppl")).Length)
+        Assert.Equal(3, File.ReadAllLines(Path.Combine(sFolder, "deals.txt")).Count(Function(s) s.StartsWith("Deal: ")))
+        Assert.Contains("|md|1" & LinDeals(2) & "|rh||ah|Board 3|", File.ReadAllText(Path.Combine(sFolder, "deals.lin")))
+    End Sub
+
+    <Fact>
     Public Sub LinInFourAndThreeHandFormConverts()
         Dim sFolder As String = NewFolder()
         ' The second deal leaves out its last hand, which the reader deduces.
@@ -66,6 +80,21 @@ Public Class ConvertTests
         Assert.False(ConvertFile(Path.Combine(sFolder, "deals.ppl")))
         Assert.Contains("Cannot convert", Titles)
         Assert.Equal({"deals.ppl"}, FileNames(sFolder))
+    End Sub
+
+    <Fact>
+    Public Sub BoardFiveIsDealerNorthVulnerableNorthSouth()
+        Dim sFolder As String = NewFolder()
+        Dim sFile As String = Path.Combine(sFolder, "deals.dlm")
+        File.WriteAllText(sFile, "[DOCUMENT]" & String.Concat(Enumerable.Range(1, 5).Select(Function(n) vbCrLf & "Board 0" & n.ToString & "=kcmpmihjoifbngmpgimbhikfme001")))
+        Assert.True(ConvertFile(sFile))
+        Dim sPbn As String() = File.ReadAllLines(Path.Combine(sFolder, "deals.pbn"))
+        Dim iBoard As Integer = Array.IndexOf(sPbn, "[Board ""5""]")
+        Assert.Equal("[Dealer ""N""]", sPbn(iBoard + 5))
+        Assert.Equal("[Vulnerable ""NS""]", sPbn(iBoard + 6))
+        Assert.Contains("|md|3" & LinDeals(0) & "|rh||ah|Board 5|sv|n|", File.ReadAllText(Path.Combine(sFolder, "deals.lin")))
+        Dim bPpl As Byte() = File.ReadAllBytes(Path.Combine(sFolder, "deals.ppl"))
+        Assert.Equal({0, 1}, {bPpl(2 + 4 * 772 + 78), bPpl(2 + 4 * 772 + 79)})
     End Sub
 
     <Fact>
