@@ -174,6 +174,7 @@ err_handler:
             sPBNonlyCardInfo(ii) = "************"
             sPBNonlyCardInfo(ii) = fDecodeParsedBaronDeal(ii)
             bOK = fMake_mCard_array(sPBNonlyCardInfo(ii), ii, True, False)  'needed to find dealer and vulnerability
+            bOK = fMakeAllPBNformattedData(ii)
             ' The dealer and vulnerability bytes index sDealer and sVulnerable directly, so a
             ' value above 3 raises and ends in the error handler.
             dum = bBaronData(ii * iiStructure + iiStartGI)

@@ -62,6 +62,19 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub PplConvertsToAPbnWithItsDeals()
+        Dim sFolder As String = NewFolder()
+        Assert.True(ConvertFile(WritePbn(sFolder, "deals.pbn", Deals), "PPL"))
+        Dim sPplFolder As String = NewFolder()
+        File.Move(Path.Combine(sFolder, "deals.ppl"), Path.Combine(sPplFolder, "deals.ppl"))
+        Assert.True(ConvertFile(Path.Combine(sPplFolder, "deals.ppl")))
+        Assert.Empty(Titles)
+        Assert.Equal(AllFive, FileNames(sPplFolder))
+        Assert.Equal(Deals, PbnDeals(Path.Combine(sPplFolder, "deals.pbn")))
+        Assert.Contains("|md|1" & LinDeals(2) & "|", File.ReadAllText(Path.Combine(sPplFolder, "deals.lin")))
+    End Sub
+
+    <Fact>
     Public Sub VersionIsTheBuildTimeOfTheDll()
         Dim sTime As String = File.GetLastWriteTime(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SydeVik.dll")).ToString("s", Globalization.CultureInfo.CreateSpecificCulture("en-US"))
         Assert.Equal("    The SydeVik.dll was compiled " & sTime, fMyVersion())
