@@ -463,10 +463,6 @@ L5:
             sPersonAtCompass &= ":"
             Debug.WriteLineIf(bDBG, "before rotate")
             sLastErrorPoint = "before rotate"
-            ' This rotation changes only mCards; the Deal line printed next comes from
-            ' sDealInPBNformat.
-            bOK = fRotateMcards(iDealNumber, bDBG, "fSaveSimplePBN")
-
             PrintLine(iWriteToFile, sDealInPBNformat(iDealNumber))
 
             PrintLine(iWriteToFile, "[Scoring " & """" & "?" & """" & "]")

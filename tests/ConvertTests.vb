@@ -75,6 +75,23 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub ChosenFormatsAreTheOnlyOnesWrittenWithTheirHands()
+        Dim sFolder As String = NewFolder()
+        Assert.True(ConvertFile(WriteLin(sFolder, LinDeals), "PBN;TXT"))
+        Assert.Equal({"deals.lin", "deals.pbn", "deals.txt"}, FileNames(sFolder))
+        Assert.Equal(Deals, PbnDeals(Path.Combine(sFolder, "deals.pbn")))
+        Dim sTxt As String() = File.ReadAllLines(Path.Combine(sFolder, "deals.txt"))
+        Assert.Contains("Deal: 2" & Space(33) & "732 986 K8 K9875", sTxt)
+        Assert.Contains("Contract: 1C-South     54 QJ8 Q9 AKT942                   A KT52 J86542 73", sTxt)
+
+        sFolder = NewFolder()
+        Assert.True(ConvertFile(WritePbn(sFolder, "deals.pbn", Deals), "PBN;LIN"))
+        Assert.Empty(Titles)
+        Assert.Equal({"deals.lin", "deals.pbn"}, FileNames(sFolder))
+        Assert.Contains("|md|1" & LinDeals(2) & "|", File.ReadAllText(Path.Combine(sFolder, "deals.lin")))
+    End Sub
+
+    <Fact>
     Public Sub VersionIsTheBuildTimeOfTheDll()
         Dim sTime As String = File.GetLastWriteTime(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SydeVik.dll")).ToString("s", Globalization.CultureInfo.CreateSpecificCulture("en-US"))
         Assert.Equal("    The SydeVik.dll was compiled " & sTime, fMyVersion())
