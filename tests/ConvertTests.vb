@@ -124,7 +124,7 @@ Public Class ConvertTests
         Assert.Equal("[Vulnerable ""NS""]", sPbn(iBoard + 6))
         Assert.Contains("|md|3" & LinDeals(0) & "|rh||ah|Board 5|sv|n|", File.ReadAllText(Path.Combine(sFolder, "deals.lin")))
         Dim bPpl As Byte() = File.ReadAllBytes(Path.Combine(sFolder, "deals.ppl"))
-        Assert.Equal({0, 1}, {bPpl(2 + 4 * 772 + 78), bPpl(2 + 4 * 772 + 79)})
+        Assert.Equal(New Byte() {0, 1}, New Byte() {bPpl(2 + 4 * 772 + 78), bPpl(2 + 4 * 772 + 79)})
     End Sub
 
     <Fact>
