@@ -50,10 +50,6 @@ Public Module Help
     Public Function ConvertFile(sFile As String, Optional sTypes As String = Nothing) As Boolean
         bGotTypes = False
         If sTypes IsNot Nothing Then fVELTAZOSendTypesToConvert(sTypes)
-        Return Closing(Function() fKGBdealConvert(sFile))
-    End Function
-
-    Public Function Closing(Of T)(work As Func(Of T)) As T
         Titles.Clear()
         Dim tick As New Timer With {.Interval = 100}
         AddHandler tick.Tick, Sub()
@@ -64,7 +60,7 @@ Public Module Help
                               End Sub
         tick.Start()
         Try
-            Return work()
+            Return fKGBdealConvert(sFile)
         Finally
             tick.Dispose()
         End Try
