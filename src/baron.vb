@@ -71,30 +71,29 @@ Public Module baron
             sFromProgram = "BridgeBaron"
             bOK = fReadBaroPPL(sPublicInputFileNameWithPathAndExtension)
             ' The arrays must be sized before fParseBaron fills them.
-            bOK = bOK And fReSetArrays(iDealCountInFile)
+            bOK = bOK AndAlso fReSetArrays(iDealCountInFile)
             ' For PPL, a failed read or a deal count over the limit stops here, before anything is
             ' written, and the function returns False.
             If bOK = False Then Exit Function
             bOK = bOK And fParseBaron()
-            bOK = bOK And fCommonSave(sExtension)
+            bOK = bOK AndAlso fCommonSave(sExtension)
         ElseIf sExtension = "PBN" Then
             sFromProgram = "PBN"
             bOK = fReadSimplePBN(sPublicInputFileNameWithPathAndExtension)
-            ' And evaluates both operands, so fCommonSave runs even when the read failed.
-            bOK = bOK And fCommonSave(sExtension)
+            bOK = bOK AndAlso fCommonSave(sExtension)
         ElseIf sExtension = "DLM" Then
             sFromProgram = "Duplimate"
             bOK = fReadSimpleDLM(sPublicInputFileNameWithPathAndExtension)
-            bOK = bOK And fCommonSave(sExtension)
+            bOK = bOK AndAlso fCommonSave(sExtension)
         ElseIf sExtension = "LIN" Then
             sFromProgram = "BridgeBaseOL"
             bOK = fReadLIN(sPublicInputFileNameWithPathAndExtension, False)
             Debug.WriteLineIf(True, "return from fReadLIN: " & bOK.ToString)
-            bOK = bOK And fCommonSave(sExtension)
+            bOK = bOK AndAlso fCommonSave(sExtension)
         ElseIf sExtension = "TXT" Then
             sFromProgram = "DeepFinesse"
             bOK = fReadDeepFinesse(sPublicInputFileNameWithPathAndExtension, False)
-            bOK = bOK And fCommonSave(sExtension)
+            bOK = bOK AndAlso fCommonSave(sExtension)
         Else
             MsgBox("Wrong extension!", vbCritical, "Error exiting routine")
             Exit Function

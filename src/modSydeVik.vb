@@ -39,7 +39,7 @@ Public Module veltazo_LINreadWrite
         baron.iDealCountInFile = Ca1000.GetUpperBound(0)
         baron.iDealCountInFileDLM = baron.iDealCountInFile
         Debug.WriteLineIf(True, "iDealCountInFile: " & baron.iDealCountInFile.ToString & " fReadLIN")
-        baron.bOK = baron.fReSetArrays(baron.iDealCountInFile - 1)
+        baron.bOK = baron.fReSetArrays(baron.iDealCountInFile)
         Debug.WriteLineIf(True, "return from fResetArrays: " & baron.bOK.ToString)
         If baron.bOK = False Then
             Exit Function

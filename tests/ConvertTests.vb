@@ -100,16 +100,21 @@ Public Class ConvertTests
 
     <Fact>
     Public Sub WrongExtensionAndTooManyDealsAreRefused()
+        bShowOnce = False
         Dim sFolder As String = NewFolder()
         File.WriteAllText(Path.Combine(sFolder, "deals.doc"), "")
         Assert.False(ConvertFile(Path.Combine(sFolder, "deals.doc")))
         Assert.Equal({"Error exiting routine"}, Titles)
 
-        sFolder = NewFolder()
-        File.WriteAllBytes(Path.Combine(sFolder, "deals.ppl"), New Byte(2 + 193 * 772 - 1) {})
-        Assert.False(ConvertFile(Path.Combine(sFolder, "deals.ppl")))
-        Assert.Contains("Cannot convert", Titles)
-        Assert.Equal({"deals.ppl"}, FileNames(sFolder))
+        ' One deal over the limit, in three formats: each is refused once and nothing is written.
+        Dim sPpl As String = Path.Combine(NewFolder(), "deals.ppl")
+        File.WriteAllBytes(sPpl, New Byte(2 + 193 * 772 - 1) {})
+        For Each sFile As String In {sPpl, WritePbn(NewFolder(), "deals.pbn", Enumerable.Repeat(Deals(0), 193).ToArray()),
+                                     WriteLin(NewFolder(), Enumerable.Repeat(LinDeals(0), 193).ToArray())}
+            Assert.False(ConvertFile(sFile))
+            Assert.Equal({"Cannot convert"}, Titles)
+            Assert.Equal({Path.GetFileName(sFile)}, FileNames(Path.GetDirectoryName(sFile)))
+        Next
     End Sub
 
     <Fact>
