@@ -160,15 +160,19 @@ L0:
                 If iCnt >= 1 And iCnt <= 13 Then
                     sMessageToUser = "spades"
                     mCards(iBoardNoDLM - 1, 0, kkDeal) &= sStringMain
+                    mCardsStatic(iBoardNoDLM - 1, 0, kkDeal) &= sStringMain
                 ElseIf iCnt >= 14 And iCnt <= 26 Then
                     sMessageToUser = "hearts"
                     mCards(iBoardNoDLM - 1, 1, kkDeal) &= sStringMain
+                    mCardsStatic(iBoardNoDLM - 1, 1, kkDeal) &= sStringMain
                 ElseIf iCnt >= 27 And iCnt <= 39 Then
                     sMessageToUser = "diamonds"
                     mCards(iBoardNoDLM - 1, 2, kkDeal) &= sStringMain
+                    mCardsStatic(iBoardNoDLM - 1, 2, kkDeal) &= sStringMain
                 ElseIf iCnt >= 40 And iCnt <= 52 Then
                     sMessageToUser = "clubs"
                     mCards(iBoardNoDLM - 1, 3, kkDeal) &= sStringMain
+                    mCardsStatic(iBoardNoDLM - 1, 3, kkDeal) &= sStringMain
                 End If
             Next iCnt
 
@@ -240,6 +244,7 @@ L0:
         fSaveDealFile = False
         MsgBox("is this needed fSaveDealFile", , "check if code used")
         If IO.File.Exists(sMyFile) Then Kill(sMyFile)
+        bOK = False
         If bNormal = True Then
             If boptDLMchecked = True Then
                 bOK = fSaveToDLM(sMyFile, 1, iDealCountInFileDLM, 1, 0)
@@ -255,7 +260,7 @@ L0:
                 MsgBox("Extension error " & vbCrLf & vbCrLf & sLocalExtension, vbCritical, "error")
             End If
         End If
-        fSaveDealFile = True
+        fSaveDealFile = bOK
 
     End Function
 
@@ -267,7 +272,6 @@ L0:
         Dim iSumToHex As Integer = 0, bDBGsavedlm As Boolean = bdbg
         ' The file always lists 99 boards; boards outside iFirstDeal to iLastDeal get a fixed
         ' filler line.
-        iDealCountInFileDLM = 99
         '
         On Error GoTo L5
         '
@@ -321,7 +325,7 @@ L0:
         Debug.WriteLineIf(bDBGsavedlm, "Start of fsavetodlm")
         Debug.WriteLineIf(bDBGsavedlm, "firstdeal " & iFirstDeal.ToString)
         Debug.WriteLineIf(bDBGsavedlm, "lastdeal " & iLastDeal.ToString)
-        For jj = 0 To iDealCountInFileDLM - 1
+        For jj = 0 To m99deals - 1
             ' Board numbers are two digits, 01 to 99.
             If jj <= 8 Then
                 sDealNumber = 0 & (jj + 1).ToString
@@ -423,13 +427,14 @@ L5:
 
         If bAtLeastOneDealEditedInThisFile = True Then
             Debug.WriteLineIf(bDBG, "bAtLeastOneDealEditedInThisFile " & bAtLeastOneDealEditedInThisFile.ToString)
-            PrintLine(iWriteToFile, "This is not a truly random file it has been")
-            PrintLine(iWriteToFile, "edited manually by " & My.Computer.Name)
-            PrintLine(iWriteToFile, My.Application.Info)
+            PrintLine(iWriteToFile, "% This is not a truly random file it has been")
+            PrintLine(iWriteToFile, "% edited manually by " & My.Computer.Name)
+            PrintLine(iWriteToFile, "% " & My.Application.Info.Title)
             ' ReDim Preserve can only change the last dimension, which here is the deal index, so
-            ' one extra deal slot is added for the fixed deal.
+            ' one extra deal slot is added for the fixed deal, which is written after the others.
             ReDim Preserve mCards(3, 3, iDealCountInFile + 1)
-            bOK = fSetLastDealToSpecific(iDealCountInFile + 1)
+            bOK = fSetLastDealToSpecific(iDealCountInFile)
+            bOK = fMakeAllPBNformattedData(iDealCountInFile)
             iKounter = iDealCountInFile + 1
         Else
             Debug.WriteLineIf(bDBG, "bAtLeastOneDealEditedInThisFile " & bAtLeastOneDealEditedInThisFile.ToString)
@@ -439,7 +444,7 @@ L5:
 
         sLastErrorPoint = "before deal loop: " & iDealCountInFile.ToString
         Debug.WriteLineIf(True, "mcards dimension " & mCards.GetUpperBound(2).ToString & " fSaveSimplePBN")
-        For iDealNumber = 0 To iDealCountInFile - 1
+        For iDealNumber = 0 To iKounter - 1
             PrintLine(iWriteToFile, "{Control " & (iDealNumber + 1).ToString & "}")
             PrintLine(iWriteToFile, "[Event " & """" & "?" & """" & "]")
             PrintLine(iWriteToFile, "[Site " & """" & "?" & """" & "]")
@@ -480,12 +485,12 @@ L5:
                 '
                 sLastErrorPoint = "before loop"
                 For iDuplicate1 = 0 To sScStringpbn.GetUpperBound(1)
-                    If sScStringpbn(iDealNumber - 1, iDuplicate1) <> "" Then PrintLine(iWriteToFile, sScStringpbn(iDealNumber - 1, iDuplicate1))
+                    If sScStringpbn(iDealNumber, iDuplicate1) <> "" Then PrintLine(iWriteToFile, sScStringpbn(iDealNumber, iDuplicate1))
                 Next
             End If
             sLastErrorPoint = "after loop"
-            ' The loop stops one short of iDealCountInFile, so a blank line follows every deal,
-            ' the last included.
+            ' A blank line follows every deal read from the file, the last included; the fixed
+            ' deal added after an edit gets none.
             If iDealNumber <> iDealCountInFile Then PrintLine(iWriteToFile, "")
         Next iDealNumber
         Debug.WriteLineIf(bDBG, "before fileclose in fsavetopbn: " & sSaveFile)
@@ -717,7 +722,9 @@ L0:
 
         sLastErrorPoint = "split in deal and result"
 
-        sTempo = Split(sTopScoreString, vbCrLf)
+        ' Line breaks at the end of the file are dropped first, so no empty last line is taken
+        ' for a deal.
+        sTempo = Split(sTopScoreString.TrimEnd(vbCr, vbLf), vbCrLf)
         nnDeal = CInt(sTempo.GetUpperBound(0))
         ReDim sResString(0 To nnDeal)
         '
@@ -725,8 +732,7 @@ L0:
         '
 
         For ii = 0 To nnDeal
-            ' Every line must contain a "|", including the empty one after a final line break, or
-            ' reading the second field raises an error.
+            ' Every line must contain a "|", or reading the second field raises an error.
             sSplitTemp = Split(sTempo(ii), "|")
             sResString(ii) = sSplitTemp(1)
             sResString(ii) = Replace(sResString(ii), vbTab, " ")

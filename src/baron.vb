@@ -44,7 +44,7 @@ Public Module baron
         ' "boardsZ1.pbn" gives "boards#1.dlm", not "boards#1#1.dlm".
         sDum2 = sName_body.Substring(sName_body.Length - 2, 2).ToUpper
         If sDum2 = "Z1" Then
-            sName_body = Replace(sName_body, sDum2, "#1")
+            sName_body = sName_body.Substring(0, sName_body.Length - 2) & "#1"
         End If
         sPBNsave = sName_body & ".pbn"
         sDLMsave = sName_body & "#1.dlm"
@@ -507,14 +507,14 @@ err_handler:
             Debug.WriteLineIf(zzz, sFN & sDealInPBNformat(ii))
         Next
         ' Entries in sMyTypes are separated by semicolons and matched case-insensitively. Unknown
-        ' entries are ignored, and a repeated entry saves that format again. Unlike the branch
-        ' below, the source's own format is not skipped, so naming it can delete and rewrite the
-        ' input file itself from the data already in memory.
+        ' entries are ignored, and a repeated entry saves that format again. As in the branch
+        ' below, the source's own format is skipped, so the input file is never rewritten.
         If bGotTypes = True Then
             Dim zSplit As String() = Split(sMyTypes, ";")
             Dim iz As Integer
             For iz = 0 To zSplit.GetUpperBound(0)
                 zSplit(iz) = zSplit(iz).ToUpper
+                If zSplit(iz) = sExt Then Continue For
                 Select Case zSplit(iz)
                     Case "PPL"
                         If System.IO.File.Exists(sBaronSave) Then Kill(sBaronSave)

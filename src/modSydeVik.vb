@@ -108,6 +108,7 @@ errhandler:
         Dim lfreefilesav As Integer
         Dim sVuln As String = ""
         Dim sDkp As String
+        On Error GoTo errhandler
         fSaveLIN = False
         Debug.WriteLineIf(False, sPublicInputFileNameWithPathAndExtension)
         Dim bpt As Integer
@@ -265,6 +266,7 @@ errhandler:
                 Next
                 ' LIN position p goes to mCards((p+2) Mod 4), giving 0→2, 1→3, 2→0 and 3→1.
                 togetcompiling.mCards((ii + 2) Mod 4, jj, iIndex2DealDataL2P) = br5
+                togetcompiling.mCardsStatic((ii + 2) Mod 4, jj, iIndex2DealDataL2P) = br5
             Next jj
         Next ii
         baron.bOK = SimplePBNandDLM.fMakeAllPBNformattedData(iIndex2DealDataL2P)
@@ -361,6 +363,7 @@ Module veltazo_DFreadWrite
                     ' A hand that does not give four suits after conversion makes c4all(jj) throw,
                     ' and the handler shows ii, jj and kk.
                     mCards(kk, jj, ii) = c4all(jj)
+                    mCardsStatic(kk, jj, ii) = c4all(jj)
                 Next jj
             Next kk
             Debug.WriteLineIf(True, "mcards dimension " & togetcompiling.mCards.GetUpperBound(2).ToString & " fReadDeepFinesse")
@@ -513,8 +516,8 @@ errors:
         Debug.WriteLineIf(True, "successfully out of fSaveDeepFinesse")
         Exit Function
 errors:
-        ' Abort returns False. Retry repeats the failing statement and Ignore continues after it,
-        ' both with the file still open.
+        ' Abort returns False and closes the file. Retry repeats the failing statement and Ignore
+        ' continues after it, both with the file still open.
         iAnswer = MsgBox(Err.Description & vbCrLf & "routine fSaveDeepFinesse" & vbCrLf, myBTN, "VELTAZO informs error in: " & b35)
         Debug.WriteLineIf(True, "error in fSaveDeepFinesse")
         Select Case iAnswer
@@ -522,6 +525,8 @@ errors:
             Case vbRetry : Resume
             Case vbIgnore : Resume Next
         End Select
+        On Error Resume Next
+        FileClose(lSavEfil)
         Exit Function
     End Function
 

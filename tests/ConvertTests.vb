@@ -18,6 +18,13 @@ Public Class ConvertTests
         Assert.Contains("Deal: 1" & Space(33) & "Q953 85 J532 T42", sTxt)
         Assert.Contains("Contract: 1C-South     T876 AJ3 QT94 Q5                   2 Q7642 A8 AK763", sTxt)
         Assert.Contains("OnLead: West" & Space(28) & "AKJ4 KT9 K76 J98", sTxt)
+
+        ' A .lin that cannot be written fails the conversion, and the .txt after it is still written.
+        sFolder = NewFolder()
+        Directory.CreateDirectory(Path.Combine(sFolder, "deals.lin"))
+        Assert.False(ConvertFile(WritePbn(sFolder, "deals.pbn", Deals)))
+        Assert.Equal({"Error"}, Titles)
+        Assert.True(File.Exists(Path.Combine(sFolder, "deals.txt")))
     End Sub
 
     <Fact>
@@ -89,6 +96,8 @@ Public Class ConvertTests
         Assert.Empty(Titles)
         Assert.Equal({"deals.lin", "deals.pbn"}, FileNames(sFolder))
         Assert.Contains("|md|1" & LinDeals(2) & "|", File.ReadAllText(Path.Combine(sFolder, "deals.lin")))
+        ' The input's own format in the list leaves the input file as it was.
+        Assert.StartsWith("% test", File.ReadAllText(Path.Combine(sFolder, "deals.pbn")))
     End Sub
 
     <Fact>
