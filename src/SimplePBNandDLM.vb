@@ -432,7 +432,7 @@ L5:
             PrintLine(iWriteToFile, "% " & My.Application.Info.Title)
             ' ReDim Preserve can only change the last dimension, which here is the deal index, so
             ' one extra deal slot is added for the fixed deal, which is written after the others.
-            ReDim Preserve mCards(3, 3, iDealCountInFile + 1)
+            ReDim Preserve mCards(3, 3, iDealCountInFile)
             bOK = fSetLastDealToSpecific(iDealCountInFile)
             bOK = fMakeAllPBNformattedData(iDealCountInFile)
             iKounter = iDealCountInFile + 1
