@@ -49,7 +49,7 @@ Public Module veltazo_LINreadWrite
         For _ii = 0 To baron.iDealCountInFile - 1 Step 1
             Ca1000(_ii) = Ca1000(_ii + 1)
         Next _ii
-        Debug.WriteLineIf(True, "mcards dimension " & togetcompiling.mCards.GetUpperBound(2).ToString & " fReadLin input")
+        Debug.WriteLineIf(True, "mcards dimension " & Declarations.mCards.GetUpperBound(2).ToString & " fReadLin input")
         ReDim Preserve Ca1000(baron.iDealCountInFile - 1)
         For _ii = 0 To baron.iDealCountInFile - 1 Step 1
             ' This is the 1-based position of the first "|" after the tag; the hand text ends just
@@ -190,7 +190,7 @@ errhandler:
         PrintLine(lfreefilesav, sGoIntoParentheses)
         FileClose(lfreefilesav)
         fSaveLIN = True
-        Debug.WriteLineIf(True, "mcards dimension " & togetcompiling.mCards.GetUpperBound(2).ToString & " fSaveLin")
+        Debug.WriteLineIf(True, "mcards dimension " & Declarations.mCards.GetUpperBound(2).ToString & " fSaveLin")
         Exit Function
 errhandler:
         On Error Resume Next
@@ -224,21 +224,21 @@ errhandler:
         sCa39 = Replace(sCa39, "H", ".")
         sCa39 = Replace(sCa39, "D", ".")
         sCa39 = Replace(sCa39, "C", ".")
-        togetcompiling.sTElinIN = sCa39
+        Declarations.sTElinIN = sCa39
         c4 = Split(sCa39, " ")
-        togetcompiling.iUBh = c4.GetUpperBound(0) ' hand 0..3
-        For ii = 0 To togetcompiling.iUBh  '0 To 3
+        Declarations.iUBh = c4.GetUpperBound(0) ' hand 0..3
+        For ii = 0 To Declarations.iUBh  '0 To 3
             c5 = Split(c4(ii), ".")
-            togetcompiling.jUBs = c5.GetUpperBound(0)
-            For jj = 0 To togetcompiling.jUBs '0 To 3
+            Declarations.jUBs = c5.GetUpperBound(0)
+            For jj = 0 To Declarations.jUBs '0 To 3
                 m3(ii, jj) = c5(jj)
             Next jj
         Next ii
         ' jUBs comes from the last hand split above, so every hand must have exactly four
         ' dot-separated suits.
         If bMustAdd = True Then
-            For jj = 0 To togetcompiling.jUBs '0 To 3
-                For ii = 0 To togetcompiling.iUBh  '0 To 3
+            For jj = 0 To Declarations.jUBs '0 To 3
+                For ii = 0 To Declarations.iUBh  '0 To 3
                     For kk = 0 To m3(ii, jj).Length - 1 '0 To 13
                         bert = m3(ii, jj).Substring(kk, 1)
                         c14(jj) = Replace(c14(jj), bert, "")
@@ -248,14 +248,14 @@ errhandler:
                 m3(3, jj) = c14(jj)
             Next jj
         End If
-        Debug.WriteLineIf(True, "mcards dimension " & togetcompiling.mCards.GetUpperBound(2).ToString & " ParseLin2PBN")
+        Debug.WriteLineIf(True, "mcards dimension " & Declarations.mCards.GetUpperBound(2).ToString & " ParseLin2PBN")
         'iUBh = 3, jUBs = 3
-        togetcompiling.iUBh = 3
-        togetcompiling.jUBs = 3
+        Declarations.iUBh = 3
+        Declarations.jUBs = 3
         ' Rebuilds each suit in A..2 order by walking c14(4). Unsorted input comes out sorted, and
         ' any char that is not a rank is dropped.
-        For ii = 0 To togetcompiling.iUBh
-            For jj = 0 To togetcompiling.jUBs
+        For ii = 0 To Declarations.iUBh
+            For jj = 0 To Declarations.jUBs
                 br5 = ""
                 For kk = 0 To 12
                     bert = c14(4).Substring(kk, 1)
@@ -265,8 +265,8 @@ errhandler:
                     End If
                 Next
                 ' LIN position p goes to mCards((p+2) Mod 4), giving 0→2, 1→3, 2→0 and 3→1.
-                togetcompiling.mCards((ii + 2) Mod 4, jj, iIndex2DealDataL2P) = br5
-                togetcompiling.mCardsStatic((ii + 2) Mod 4, jj, iIndex2DealDataL2P) = br5
+                Declarations.mCards((ii + 2) Mod 4, jj, iIndex2DealDataL2P) = br5
+                Declarations.mCardsStatic((ii + 2) Mod 4, jj, iIndex2DealDataL2P) = br5
             Next jj
         Next ii
         baron.bOK = SimplePBNandDLM.fMakeAllPBNformattedData(iIndex2DealDataL2P)
@@ -366,7 +366,7 @@ Module veltazo_DFreadWrite
                     mCardsStatic(kk, jj, ii) = c4all(jj)
                 Next jj
             Next kk
-            Debug.WriteLineIf(True, "mcards dimension " & togetcompiling.mCards.GetUpperBound(2).ToString & " fReadDeepFinesse")
+            Debug.WriteLineIf(True, "mcards dimension " & Declarations.mCards.GetUpperBound(2).ToString & " fReadDeepFinesse")
             baron.bOK = SimplePBNandDLM.fMakeAllPBNformattedData(ii)
             Debug.WriteLineIf(False, SimplePBNandDLM.sDealInPBNformat(ii) & "  ii:" & ii.ToString & "  readdeepfinesse")
         Next ii
@@ -506,7 +506,7 @@ errors:
             PrintLine(lSavEfil, "Lead: Any")
             PrintLine(lSavEfil, "Result: ")
             PrintLine(lSavEfil, "Commentary:")
-            PrintLine(lSavEfil, "Converted deal #" & (bnk + 1).ToString & " from " & togetcompiling.sPublicInputFileNameWithPathAndExtension)
+            PrintLine(lSavEfil, "Converted deal #" & (bnk + 1).ToString & " from " & Declarations.sPublicInputFileNameWithPathAndExtension)
             PrintLine(lSavEfil, "")
         Next bnk
         FileClose(lSavEfil)

@@ -1,4 +1,4 @@
-Public Module togetcompiling
+Public Module Declarations
     ' its better to put declarations first
     Public sDealerArray(3) As String
     Public Bernasconi As String
