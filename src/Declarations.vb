@@ -2,9 +2,7 @@ Public Module Declarations
     ' its better to put declarations first
     Public sDealerArray(3) As String
     Public Bernasconi As String
-    '--------------not yet in use----------------
     Public Const BerIndex As String = "AKQJT98765432x"
-    '-----------------------------
     Public mCards(3, 3, 0) As String
     Public mCardsStatic(3, 3, 0) As String
     Public m99deals As Integer = 99

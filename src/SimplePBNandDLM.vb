@@ -28,8 +28,8 @@ Public Module SimplePBNandDLM
         ' Each "[Deal " gets sMySplit in front, so Split gives the text before the first deal as
         ' element 0 and one element per deal after it. The file must not contain sMySplit anywhere
         ' else, or the deal count is off.
-        sSimpleLowd = Replace(sSimpleLowd, sDealTag, sMySplit & "[Deal ")
-        Debug.WriteLineIf(False, sMySplit & "[Deal ")
+        sSimpleLowd = Replace(sSimpleLowd, sDealTag, sMySplit & sDealTag)
+        Debug.WriteLineIf(False, sMySplit & sDealTag)
         Debug.WriteLineIf(False, sSimpleLowd)
         sFullData = Split(sSimpleLowd, sMySplit)
         If sFullData.GetUpperBound(0) >= 2 Then Debug.WriteLineIf(False, sFullData(2))
@@ -76,8 +76,8 @@ L0:
         Dim iReadFromFile As Integer, sFullData As String, iFileLength As Integer
         Dim bTraceDBG As Boolean = 0, sMessageToUser As String
 
-        iDealCountInFileDLM = 99
-        iDealCountInFile = 99
+        iDealCountInFileDLM = m99deals
+        iDealCountInFile = m99deals
         sMessageToUser = " before reset arrays"
         ' Arrays are first sized for 99 deals before the file is read, then resized below to the
         ' real board count.
@@ -156,7 +156,7 @@ L0:
             For iCnt = 1 To 52
                 ' The single digit character converts to an Integer implicitly.
                 iBoardNoDLM = Bernasconi.Substring(iCnt - 1, 1)
-                sStringMain = "AKQJT98765432x".Substring((iCnt - 1) Mod 13, 1)
+                sStringMain = BerIndex.Substring((iCnt - 1) Mod 13, 1)
                 If iCnt >= 1 And iCnt <= 13 Then
                     sMessageToUser = "spades"
                     mCards(iBoardNoDLM - 1, 0, kkDeal) &= sStringMain
@@ -223,7 +223,7 @@ L0:
             ' The hands must be separated by single spaces. Any other spacing shifts the split and
             ' either fails the length check below or raises an index error.
             sToNtransform = Split(sValue, " ")
-            fNormalizePBNdeal = "[Deal " & """" & "N:" & sToNtransform((0 + iNFromWhere) Mod 4) & " " & sToNtransform((1 + iNFromWhere) Mod 4) & " " _
+            fNormalizePBNdeal = sDealTag & """" & "N:" & sToNtransform((0 + iNFromWhere) Mod 4) & " " & sToNtransform((1 + iNFromWhere) Mod 4) & " " _
             & sToNtransform((2 + iNFromWhere) Mod 4) & " " & sToNtransform((3 + iNFromWhere) Mod 4) & """" & "]"
             If Len(fNormalizePBNdeal) <> 78 Then
                 Debug.WriteLine("conversion error for deal. " & sDealInPBNLongForm)
@@ -275,7 +275,7 @@ L0:
         '
         On Error GoTo L5
         '
-        If iLastDeal > 99 Then iLastDealBeingWritten = 99 Else iLastDealBeingWritten = iLastDeal
+        If iLastDeal > m99deals Then iLastDealBeingWritten = m99deals Else iLastDealBeingWritten = iLastDeal
         iWriteToFile = FreeFile()
         If IO.File.Exists(sSaveFile) Then Kill(sSaveFile)
         FileOpen(iWriteToFile, sSaveFile, OpenMode.Output)
@@ -554,7 +554,7 @@ L0:
                         ' The index is the 1-based rank, ace 1 to two 13, plus 13 per suit.
                         ' Example: the king of hearts is 2 + 13 = 15. The stored value is the hand
                         ' index plus 1.
-                        iPositionNo = InStr("AKQJT98765432x", CardOnWork)
+                        iPositionNo = InStr(BerIndex, CardOnWork)
                         aBernasconiArray(iPositionNo + 13 * jj) = ii + 1
                     Next kk
                 Else
@@ -1016,7 +1016,7 @@ L0:
             sStringToWatch &= mCards(ii, jj, iIndex2DealdataMAP) & " "
         Next ii
         sStringToWatch = sStringToWatch.Trim
-        sDealInPBNformat(iIndex2DealdataMAP) = "[Deal " & """" & "N:" & sStringToWatch & """" & "]"
+        sDealInPBNformat(iIndex2DealdataMAP) = sDealTag & """" & "N:" & sStringToWatch & """" & "]"
         Debug.WriteLineIf(True, sDealInPBNformat(iIndex2DealdataMAP) & " fMakeAllPBNformattedData input ")
         sStringToWatch = ""
         ' The second line starts from hand (deal index Mod 4), matching the dealer for that board:
@@ -1029,7 +1029,7 @@ L0:
         Next ii
         sStringToWatch = sStringToWatch.Trim
         Dim sStringString As String = myHands.Substring(iIndex2DealdataMAP Mod 4, 1)
-        sDealInPBNformatSTD(iIndex2DealdataMAP) = "[Deal " & """" & sStringString & ":" & sStringToWatch & """" & "]"
+        sDealInPBNformatSTD(iIndex2DealdataMAP) = sDealTag & """" & sStringString & ":" & sStringToWatch & """" & "]"
         Debug.WriteLineIf(True, sDealInPBNformatSTD(iIndex2DealdataMAP) & " fMakeAllPBNformattedData input STD")
         fMakeAllPBNformattedData = True
         Debug.WriteLineIf(True, "mcards dimension " & mCards.GetUpperBound(2).ToString & " fMakeAllPBNformattedData")

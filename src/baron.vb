@@ -260,7 +260,7 @@ err_handler:
         ' Each record is 772 bytes (iiStructure) and FilePut positions are one-based, so record 0
         ' starts at position 3, right after the two header bytes that fReadBaroPPL skips. Record 2
         ' starts at 3 + 2 * 772 = 1547.
-        Dim ifN As Integer = 3 + iFileIndex * 772  'iiStructure , one deal has 772 bytes !
+        Dim ifN As Integer = 3 + iFileIndex * iiStructure
         Dim iPart As String = "000" & (iFileIndex + 1).ToString
         iPart = iPart.Substring(iPart.Length - 3, 3)
         iPart = "Deal_" & iPart
