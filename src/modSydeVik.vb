@@ -10,18 +10,18 @@ Public Module veltazo_LINreadWrite
         bDBG = True
         fReadLIN = False
 
-        Dim _ii As Int32
+        Dim ii As Integer
         Dim jj As Integer
         Dim iDealLength As Integer
         Dim lFreeFileLIN As Integer
-        Dim _iLenLin As Integer
-        _iLenLin = CInt(FileLen(sReadFile))
+        Dim iLenLin As Integer
+        iLenLin = CInt(FileLen(sReadFile))
 
         lFreeFileLIN = FreeFile()
         Dim sLine As String
         Dim sDl As String
         ' --- read the file contents in sLine ---
-        sLine = Space(_iLenLin)
+        sLine = Space(iLenLin)
         FileOpen(lFreeFileLIN, sReadFile, OpenMode.Binary, , _
             OpenShare.Default)
         FileGet(lFreeFileLIN, sLine)
@@ -46,45 +46,45 @@ Public Module veltazo_LINreadWrite
         End If
         'the array is one too big
         'move elements down one step
-        For _ii = 0 To baron.iDealCountInFile - 1 Step 1
-            Ca1000(_ii) = Ca1000(_ii + 1)
-        Next _ii
+        For ii = 0 To baron.iDealCountInFile - 1 Step 1
+            Ca1000(ii) = Ca1000(ii + 1)
+        Next ii
         Debug.WriteLineIf(True, "mcards dimension " & Declarations.mCards.GetUpperBound(2).ToString & " fReadLin input")
         ReDim Preserve Ca1000(baron.iDealCountInFile - 1)
-        For _ii = 0 To baron.iDealCountInFile - 1 Step 1
+        For ii = 0 To baron.iDealCountInFile - 1 Step 1
             ' This is the 1-based position of the first "|" after the tag; the hand text ends just
             ' before it. With no "|" the Substring below throws, and the handler reports the file
             ' as not LIN.
-            jj = InStr(1, Ca1000(_ii), "|")
+            jj = InStr(1, Ca1000(ii), "|")
 
             'new line
-            SimplePBNandDLM.sOneDealString(_ii) = Ca1000(_ii).Substring(1, jj - 2)
+            SimplePBNandDLM.sOneDealString(ii) = Ca1000(ii).Substring(1, jj - 2)
             'new line 18.nov.2014 removes the newline char that may appear
             ' as the last char
-            iDealLength = SimplePBNandDLM.sOneDealString(_ii).Length
+            iDealLength = SimplePBNandDLM.sOneDealString(ii).Length
             ' A length of 54 means a trailing newline char was caught; drop it so the length tests
             ' below still match.
             If iDealLength = 54 Then
-                SimplePBNandDLM.sOneDealString(_ii) = SimplePBNandDLM.sOneDealString(_ii).Substring(0, iDealLength - 1)
+                SimplePBNandDLM.sOneDealString(ii) = SimplePBNandDLM.sOneDealString(ii).Substring(0, iDealLength - 1)
                 iDealLength = 53
             End If
 
             'end new line 18.nov.2014
 
             If iDealLength = 53 Then
-                baron.bOK = fParseLIN2PBN(SimplePBNandDLM.sOneDealString(_ii), _ii, True)
+                baron.bOK = fParseLIN2PBN(SimplePBNandDLM.sOneDealString(ii), ii, True)
             Else
                 If iDealLength = 71 Then
-                    baron.bOK = fParseLIN2PBN(SimplePBNandDLM.sOneDealString(_ii), _ii, False)
+                    baron.bOK = fParseLIN2PBN(SimplePBNandDLM.sOneDealString(ii), ii, False)
                 Else
                     ' Other lengths only warn; that deal keeps its reset values and the loop goes
                     ' on.
-                    MsgBox("Deal data length is " & iDealLength.ToString & ", deal " & _ii.ToString, , "error in length")
+                    MsgBox("Deal data length is " & iDealLength.ToString & ", deal " & ii.ToString, , "error in length")
                 End If
 
             End If
 
-        Next _ii
+        Next ii
         fReadLIN = True
         Debug.WriteLineIf(True, "fReadLIN run to end without errors")
         Exit Function
@@ -100,7 +100,7 @@ errhandler:
     End Function
     'new 22mar2014
     Public Function fSaveLIN(ByVal sSaveFile As String, ByVal iIndextoText As Integer, ByVal bDBG As Boolean) As Boolean
-        Dim _ii As Integer
+        Dim ii As Integer
         Dim sFirstPartOfParenthes As String = ""
         Dim sScPart As String
         Dim sBDB As String
@@ -139,9 +139,9 @@ errhandler:
         Dim iWe As Integer
         Dim iBpart As Integer
 
-        For _ii = 0 To (baron.iDealCountInFile - 1) Step 1
+        For ii = 0 To (baron.iDealCountInFile - 1) Step 1
             ' The dealer digit rotates every board, starting with board 1 at "3", then 4, 1, 2.
-            iBpart = _ii Mod 4
+            iBpart = ii Mod 4
             Select Case iBpart
                 Case 0
                     sFirstPartOfParenthes = "3"
@@ -153,9 +153,9 @@ errhandler:
                     sFirstPartOfParenthes = "2"
             End Select
             ' Vulnerability repeats every 16 boards, and the four-board group index shifts the
-            ' 0..3 cycle. Board 1 (_ii 0) gives 0 "o", board 5 (_ii 4) gives (1+4) Mod 4 = 1 "n",
+            ' 0..3 cycle. Board 1 (ii 0) gives 0 "o", board 5 (ii 4) gives (1+4) Mod 4 = 1 "n",
             ' and board 17 gives 0 again.
-            iWe = ((_ii \ 4) + (_ii Mod 16)) Mod 4
+            iWe = ((ii \ 4) + (ii Mod 16)) Mod 4
             Select Case iWe
                 Case 0
                     sVuln = "o"
@@ -167,19 +167,19 @@ errhandler:
                     sVuln = "b"
             End Select
             '-----------------------------------------------------------
-            sBDB = (_ii + 1).ToString
+            sBDB = (ii + 1).ToString
             sScPart = ""
             ' Hands go out in the order mCards 2, 3, 0, 1. fParseLIN2PBN maps LIN position p to
             ' mCards((p+2) Mod 4), so a file written here reads back to the same hands. All four
             ' hands are written, so each deal reads back in the 71-char form.
-            sScPart = sScPart & "S" & mCards(2, 0, _ii) & "H" & mCards(2, 1, _ii) & "D" & mCards(2, 2, _ii) & "C" & mCards(2, 3, _ii) & ","
-            sScPart = sScPart & "S" & mCards(3, 0, _ii) & "H" & mCards(3, 1, _ii) & "D" & mCards(3, 2, _ii) & "C" & mCards(3, 3, _ii) & ","
-            sScPart = sScPart & "S" & mCards(0, 0, _ii) & "H" & mCards(0, 1, _ii) & "D" & mCards(0, 2, _ii) & "C" & mCards(0, 3, _ii) & ","
-            sScPart = sScPart & "S" & mCards(1, 0, _ii) & "H" & mCards(1, 1, _ii) & "D" & mCards(1, 2, _ii) & "C" & mCards(1, 3, _ii)
+            sScPart = sScPart & "S" & mCards(2, 0, ii) & "H" & mCards(2, 1, ii) & "D" & mCards(2, 2, ii) & "C" & mCards(2, 3, ii) & ","
+            sScPart = sScPart & "S" & mCards(3, 0, ii) & "H" & mCards(3, 1, ii) & "D" & mCards(3, 2, ii) & "C" & mCards(3, 3, ii) & ","
+            sScPart = sScPart & "S" & mCards(0, 0, ii) & "H" & mCards(0, 1, ii) & "D" & mCards(0, 2, ii) & "C" & mCards(0, 3, ii) & ","
+            sScPart = sScPart & "S" & mCards(1, 0, ii) & "H" & mCards(1, 1, ii) & "D" & mCards(1, 2, ii) & "C" & mCards(1, 3, ii)
             ' "|mb|1C" is a fixed placeholder; only the cards, dealer and vulnerability carry deal
             ' data.
             sGoIntoParentheses = sGoIntoParentheses & "|md|" & sFirstPartOfParenthes & sScPart & "|rh||ah|" & "Board " & sBDB & "|sv|" & sVuln & "|mb|1C|pg|" & vbCrLf & "|nt|Click arrow again for next deal! " & vbCrLf
-        Next _ii
+        Next ii
         lfreefilesav = FreeFile()
         ' Any existing file at the target path is deleted before writing.
         If System.IO.File.Exists(sSaveFile) Then
