@@ -37,7 +37,7 @@ Public Module SimplePBNandDLM
         sSimpleLowd = ""
         ' The upper bound equals the number of "[Deal " tags, since element 0 is the preamble.
         ' Example: three tags give elements 0 to 3 and a count of 3.
-        iDealCountInFile = CInt(sFullData.GetUpperBound(0).ToString)
+        iDealCountInFile = sFullData.GetUpperBound(0)
         bOK = fReSetArrays(iDealCountInFile)
         If bOK = False Then Exit Function
         ' Shift every deal down one slot to drop the preamble, then trim the array to the deal
@@ -146,7 +146,6 @@ L0:
                 Debug.WriteLineIf(bTraceDBG, Bernasconi & "<--" & iCnt.ToString)
             Next iCnt
             Debug.WriteLineIf(bTraceDBG, Bernasconi & "<--deal:" & kkDeal.ToString)
-            Dim sSpades As String = "", sHearts As String = "", sDiamonds As String = "", sClubs As String = ""
 
             Debug.WriteLineIf(True, "mcards dimension " & mCards.GetUpperBound(2).ToString & " fReadSimpleDLM")
             ' Card order is spades ace to two for 1 to 13, then hearts, diamonds and clubs. (iCnt
@@ -533,7 +532,6 @@ L0:
     Public Function fMakeBernasconiArray(iCurrentDealBA As Integer, bdbg As Boolean) As Boolean
 
         Dim kk As Integer, ii As Integer, iThisLength As Integer, jj As Integer, iPositionNo As Integer, sPrintToUser As String, CardOnWork As String
-        Dim bBernasconibDBG As Boolean = bdbg
         On Error GoTo L0
         ' Clear all slots so that a card absent from every hand stays 0.
         For kk = 0 To 52
@@ -725,7 +723,7 @@ L0:
         ' Line breaks at the end of the file are dropped first, so no empty last line is taken
         ' for a deal.
         sTempo = Split(sTopScoreString.TrimEnd(vbCr, vbLf), vbCrLf)
-        nnDeal = CInt(sTempo.GetUpperBound(0))
+        nnDeal = sTempo.GetUpperBound(0)
         ReDim sResString(0 To nnDeal)
         '
         sLastErrorPoint = "take away extra spaces in string"

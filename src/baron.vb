@@ -130,15 +130,13 @@ err_handler:
     Public Function fReadBaroPPL(sFN As String) As Boolean   'reads binary deal data
         On Error GoTo err_handler
         fReadBaroPPL = False
-        Dim bTempByte As Byte, iHDL As Integer, iVICK As Integer
+        Dim bTempByte As Byte, iHDL As Integer
         Dim iFilelength As Integer = FileLen(sFN), ii As Integer
         iHDL = FreeFile()
-        Dim iVICL As Integer = iiStructure '772
         ' The file holds two header bytes, then one 772-byte record per deal. A 2318-byte file
         ' gives (2318 - 2) / 772 = 3 deals. The Double result is rounded when stored in an
         ' Integer.
-        iVICK = (iFilelength - 2) / iVICL
-        iDealCountInFile = iVICK
+        iDealCountInFile = (iFilelength - 2) / iiStructure
         ReDim bBaronData(iFilelength - 2 - 1)
         ' This is called before the file is opened, so a file over the deal limit is rejected
         ' without being read.

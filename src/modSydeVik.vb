@@ -204,13 +204,10 @@ errhandler:
         Dim jj As Integer
         Dim kk As Integer
         Dim bert As String = ""
-        Dim brt3 As String = ""
-        Dim br4 As String = ""
         Dim br5 As String = ""
         Dim c5(), c4() As String
         Dim c14(4) As String
         Dim m3(3, 3) As String
-        Dim btc As Boolean = True
         On Error GoTo enderror
         fParseLIN2PBN = False
         ' The full rank list is in descending order. c14(0..3) are per-suit working copies for
@@ -333,16 +330,16 @@ Module veltazo_DFreadWrite
         b35 = "before  loop"
         For ii = 0 To baron.iDealCountInFile - 1 Step 1
             c3 = Split(c2(ii), vbCrLf)
-            Debug.WriteLineIf(If(ii = 12, True, False), c3(0) & vbCrLf & c3(1) & vbCrLf & c3(2)) 'ok
+            Debug.WriteLineIf(ii = 12, c3(0) & vbCrLf & c3(1) & vbCrLf & c3(2)) 'ok
             c4(0) = c3(0).Substring(30, c3(0).Length - 30).Trim
-            Debug.WriteLineIf(If(ii = 12, True, False), c4(0))
+            Debug.WriteLineIf(ii = 12, c4(0))
             c4(3) = c3(1).Substring(19, 30).Trim
-            Debug.WriteLineIf(If(ii = 12, True, False), c4(3))
+            Debug.WriteLineIf(ii = 12, c4(3))
             c4(1) = c3(1).Substring(49, c3(1).Length - 49).Trim
-            Debug.WriteLineIf(If(ii = 12, True, False), c4(1))
+            Debug.WriteLineIf(ii = 12, c4(1))
             c4(2) = c3(2).Substring(30, c3(2).Length - 30).Trim
-            Debug.WriteLineIf(If(ii = 12, True, False), c4(2))
-            Debug.WriteLineIf(If(ii = 12, True, False), "---------------------")
+            Debug.WriteLineIf(ii = 12, c4(2))
+            Debug.WriteLineIf(ii = 12, "---------------------")
             ' Voids are "-" and suits are space-separated. Longer void patterns are replaced
             ' first, so each "-" becomes exactly one empty suit. For example "AK - QJ2 T9" becomes
             ' "AK..QJ2.T9", and a leading "- - - " gives "...".
@@ -356,7 +353,7 @@ Module veltazo_DFreadWrite
                 c4(kk) = Replace(c4(kk), " -", ".")
                 c4(kk) = Replace(c4(kk), "- ", ".")
                 c4(kk) = Replace(c4(kk), " ", ".")
-                Debug.WriteLineIf(If(ii = 12, True, False), c4(kk))
+                Debug.WriteLineIf(ii = 12, c4(kk))
                 Debug.WriteLineIf(True, c4(kk) & " " & "Deal: " & (ii + 1).ToString & " Hand: " & kk.ToString)
                 c4all = Split(c4(kk), ".")
                 For jj = 0 To 3
