@@ -262,8 +262,8 @@ err_handler:
         Dim iPart As String = "000" & (iFileIndex + 1).ToString
         iPart = iPart.Substring(iPart.Length - 3, 3)
         iPart = "Deal_" & iPart
-        Dim legthTest As String
-        legthTest = iPart
+        Dim sLastErrorPoint As String
+        sLastErrorPoint = iPart
         ' The tag is "Deal_" plus the last three digits of the deal number, so index 0 gives
         ' "Deal_001". With the quotes it fills offsets 0 to 9. The length checks in this routine
         ' only warn, and the record is written anyway.
@@ -272,7 +272,7 @@ err_handler:
         End If
         FilePut(iHDL, Chr(34) & iPart & Chr(34), ifN + iiStartFN)   'iiStartFN = 0 in Bareb.vb
         iPart = sReadFromFile
-        legthTest = iPart
+        sLastErrorPoint = iPart
         xxxx = iPart.Length
         ' The field is always 33 characters. Names of 28 to 33 characters are cut to 27 after
         ' "File: ". Names of 19 to 27 characters are cut to 18 after "Original file: ". Shorter
@@ -293,7 +293,7 @@ err_handler:
         FilePut(iHDL, Chr(34) & iPart & Chr(34), ifN + iiStartFD)   'iiStartFD = 10 in Bareb.vb
         ' This writes offset 45, between the filename field and the deal data.
         FilePut(iHDL, 0, ifN - 1 + iiStartDE)   'iiStartDE = 46 in Bareb.vb
-        legthTest = " before loop 1"
+        sLastErrorPoint = " before loop 1"
         For ii = 0 To 31
             FilePut(iHDL, bDealDataFromPBN(ii, iFileIndex), ii + ifN + iiStartDE)
         Next
@@ -306,14 +306,14 @@ err_handler:
         xxxx = ((iFileIndex \ 4) + iFileIndex Mod 16) Mod 4
         Debug.WriteLineIf(False, "    VulnerableHex: " & Hex(xxxx) & " " & Chr(xxxx) & "   deal index: " & iFileIndex.ToString)
         FilePut(iHDL, Chr(xxxx), ifN + iiStartVU)
-        legthTest = " before loop 2"
+        sLastErrorPoint = " before loop 2"
         ' 0 and 53 here are Integer values, which FilePut writes as four bytes each. Every later
         ' write in this routine lands at a higher offset and overwrites that spill, so the fields
         ' must stay in ascending offset order.
         For ii = 0 To 37
             FilePut(iHDL, 0, ifN + ii + iiStartBI)   'iiStartBI = 80 in Bareb.vb
         Next
-        legthTest = " before loop 3"
+        sLastErrorPoint = " before loop 3"
         For ii = 0 To 51
             FilePut(iHDL, 53, ifN + ii + iiStartPL)  'iiStartPL = 118 in Bareb.vb
         Next
@@ -323,7 +323,7 @@ err_handler:
         FilePut(iHDL, 255, ifN + 3 + iiStartNUFF)
         FilePut(iHDL, 255, ifN + 4 + iiStartNUFF)
         FilePut(iHDL, 0, ifN + 5 + iiStartNUFF)     'iiStartNUFF = 170 in bareb.vb
-        legthTest = " before loop 4"
+        sLastErrorPoint = " before loop 4"
         For ii = 0 To 55   'iiStartSP = 176 in bareb.vb
             FilePut(iHDL, 32, ifN + ii + iiStartSP)
         Next
@@ -337,14 +337,14 @@ err_handler:
         If sLongComment.Length <> 540 Then
             MsgBox(sLongComment, vbCritical, "Length error, exiting")
         End If
-        legthTest = " before loop 5"
+        sLastErrorPoint = " before loop 5"
         For ii = 0 To 539
             FilePut(iHDL, (sLongComment.Substring(ii, 1)), ii + ifN + iiStartCO, False)
         Next
         Return True
         Exit Function
 err_handler:
-        MsgBox("error in fWriteOneBaronDeal" & vbCrLf & Err.Description & vbCrLf & legthTest, vbOKOnly, "index ii:" & ii.ToString)
+        MsgBox("error in fWriteOneBaronDeal" & vbCrLf & Err.Description & vbCrLf & sLastErrorPoint, vbOKOnly, "index ii:" & ii.ToString)
         Return False
     End Function
 

@@ -291,10 +291,10 @@ Module veltazo_DFreadWrite
         Dim c4(3) As String
         On Error GoTo errors
         fReadDeepFinesse = False
-        Dim b35 As String = "start"
+        Dim sLastErrorPoint As String = "start"
         Dim c2, c3, c4all As String()
-        Dim xXZwyqp As String = vbCrLf & "Deal:"
-        Dim xXZwyqpX As String = vbCrLf & "XZwyqpDeal:"
+        Dim sDealStart As String = vbCrLf & "Deal:"
+        Dim sMarkedDealStart As String = vbCrLf & "XZwyqpDeal:"
         lread = CInt(FileLen(sFi))
         Debug.WriteLineIf(True, "iFiLe: " & lread.ToString)
         lFreeFileRDeep = FreeFile()
@@ -306,28 +306,28 @@ Module veltazo_DFreadWrite
         ' start has no line break before it, so it gets no marker and goes with the header part.
         sBFdeep = sBFdeep.Trim
         '---- mark each deal, so that the file can be split into deals ---------
-        sBFdeep = Replace(sBFdeep, xXZwyqp, xXZwyqpX)
+        sBFdeep = Replace(sBFdeep, sDealStart, sMarkedDealStart)
         c2 = Split(sBFdeep, "XZwyqp")
         baron.iDealCountInFile = c2.GetUpperBound(0)
         Debug.WriteLineIf(True, "iDealCountInFile; " & baron.iDealCountInFile.ToString)
         '=======================
-        b35 = "readok"
+        sLastErrorPoint = "readok"
         '===== new 9.5.2014 ===
         For ii = 0 To baron.iDealCountInFile - 1 Step 1
             'this code moves c2(1) to c2(0) etc.
             c2(ii) = c2(1 + ii)
         Next ii
-        b35 = "move down ok"
+        sLastErrorPoint = "move down ok"
         ReDim Preserve c2(baron.iDealCountInFile - 1)
         baron.bOK = baron.fReSetArrays(baron.iDealCountInFile)
         If baron.bOK = False Then Exit Function
         '=======================
-        b35 = "before som debug"
+        sLastErrorPoint = "before som debug"
         For ii = 0 To baron.iDealCountInFile - 1
             Debug.WriteLineIf(False, ii.ToString & vbCrLf & c2(ii) & vbCrLf & "------------------------------")
         Next ii
         '=======================
-        b35 = "before  loop"
+        sLastErrorPoint = "before  loop"
         For ii = 0 To baron.iDealCountInFile - 1 Step 1
             c3 = Split(c2(ii), vbCrLf)
             Debug.WriteLineIf(ii = 12, c3(0) & vbCrLf & c3(1) & vbCrLf & c3(2)) 'ok
@@ -372,7 +372,7 @@ errors:
         MsgBox("ii: " & ii.ToString & vbCrLf & _
         "jj: " & jj.ToString & vbCrLf & _
         "kk: " & kk.ToString & vbCrLf & _
-         Err.Description & vbCrLf & b35, , " in freaddeepfinesse")
+         Err.Description & vbCrLf & sLastErrorPoint, , " in freaddeepfinesse")
         Exit Function
     End Function
     'ok translated into vb-Net  24nov 2013
@@ -390,9 +390,9 @@ errors:
         Dim bnk As Integer
         Dim bnumst As Integer
         Dim bert As Integer
-        Dim b35 As String
+        Dim sLastErrorPoint As String
         Dim sXp As String
-        b35 = "start of fSaveDeepFinesse"
+        sLastErrorPoint = "start of fSaveDeepFinesse"
         ' "#" in the path is replaced by "Z" before the file is opened.
         sXp = Replace(sFI, "#", "Z")
         lSavEfil = FreeFile()
@@ -509,13 +509,13 @@ errors:
         FileClose(lSavEfil)
         '-------- end save code
         fSaveDeepFinesse = True
-        b35 = "successfully out of fSaveDeepFinesse"
+        sLastErrorPoint = "successfully out of fSaveDeepFinesse"
         Debug.WriteLineIf(True, "successfully out of fSaveDeepFinesse")
         Exit Function
 errors:
         ' Abort returns False and closes the file. Retry repeats the failing statement and Ignore
         ' continues after it, both with the file still open.
-        iAnswer = MsgBox(Err.Description & vbCrLf & "routine fSaveDeepFinesse" & vbCrLf, myBTN, "VELTAZO informs error in: " & b35)
+        iAnswer = MsgBox(Err.Description & vbCrLf & "routine fSaveDeepFinesse" & vbCrLf, myBTN, "VELTAZO informs error in: " & sLastErrorPoint)
         Debug.WriteLineIf(True, "error in fSaveDeepFinesse")
         Select Case iAnswer
             Case vbAbort
