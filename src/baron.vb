@@ -259,38 +259,38 @@ err_handler:
         ' starts at position 3, right after the two header bytes that fReadBaroPPL skips. Record 2
         ' starts at 3 + 2 * 772 = 1547.
         Dim ifN As Integer = 3 + iFileIndex * iiStructure
-        Dim iPart As String = "000" & (iFileIndex + 1).ToString
-        iPart = iPart.Substring(iPart.Length - 3, 3)
-        iPart = "Deal_" & iPart
+        Dim sPart As String = "000" & (iFileIndex + 1).ToString
+        sPart = sPart.Substring(sPart.Length - 3, 3)
+        sPart = "Deal_" & sPart
         Dim sLastErrorPoint As String
-        sLastErrorPoint = iPart
+        sLastErrorPoint = sPart
         ' The tag is "Deal_" plus the last three digits of the deal number, so index 0 gives
         ' "Deal_001". With the quotes it fills offsets 0 to 9. The length checks in this routine
         ' only warn, and the record is written anyway.
-        If iPart.Length <> 8 Then
-            MsgBox("length error " & vbCrLf & iPart, vbOKOnly, "fWriteOneBaronDeal")
+        If sPart.Length <> 8 Then
+            MsgBox("length error " & vbCrLf & sPart, vbOKOnly, "fWriteOneBaronDeal")
         End If
-        FilePut(iHDL, Chr(34) & iPart & Chr(34), ifN + iiStartFN)   'iiStartFN = 0 in Bareb.vb
-        iPart = sReadFromFile
-        sLastErrorPoint = iPart
-        xxxx = iPart.Length
+        FilePut(iHDL, Chr(34) & sPart & Chr(34), ifN + iiStartFN)   'iiStartFN = 0 in Bareb.vb
+        sPart = sReadFromFile
+        sLastErrorPoint = sPart
+        xxxx = sPart.Length
         ' The field is always 33 characters. Names of 28 to 33 characters are cut to 27 after
         ' "File: ". Names of 19 to 27 characters are cut to 18 after "Original file: ". Shorter
         ' names are padded, so "a.pbn" gives "Original file: a.pbn" plus 13 spaces. With the
         ' quotes the field fills offsets 10 to 44.
         If xxxx > 33 Then
-            iPart = iPart.Substring(0, 33)
+            sPart = sPart.Substring(0, 33)
         ElseIf xxxx > 27 Then
-            iPart = "File: " & iPart.Substring(0, 27)
+            sPart = "File: " & sPart.Substring(0, 27)
         ElseIf xxxx > 18 Then
-            iPart = "Original file: " & iPart.Substring(0, 18)
+            sPart = "Original file: " & sPart.Substring(0, 18)
         Else
-            iPart = "Original file: " & iPart & Space(18 - xxxx)
+            sPart = "Original file: " & sPart & Space(18 - xxxx)
         End If
-        If iPart.Length <> 33 Then
-            MsgBox(ii.ToString & " " & iPart & vbCrLf & "length error", vbOKOnly, iPart.Length.ToString)
+        If sPart.Length <> 33 Then
+            MsgBox(ii.ToString & " " & sPart & vbCrLf & "length error", vbOKOnly, sPart.Length.ToString)
         End If
-        FilePut(iHDL, Chr(34) & iPart & Chr(34), ifN + iiStartFD)   'iiStartFD = 10 in Bareb.vb
+        FilePut(iHDL, Chr(34) & sPart & Chr(34), ifN + iiStartFD)   'iiStartFD = 10 in Bareb.vb
         ' This writes offset 45, between the filename field and the deal data.
         FilePut(iHDL, 0, ifN - 1 + iiStartDE)   'iiStartDE = 46 in Bareb.vb
         sLastErrorPoint = " before loop 1"
