@@ -71,7 +71,7 @@ L0:
     End Function
     Public Function fReadSimpleDLM(sOpenfile As String) As Boolean
         Dim iCnt As Integer, kkDeal As Integer, iBoardNoDLM As Integer
-        Dim iTestDollar As Integer, iNorthSouth As Integer, iEastWest As Integer, iTestEastWest As Integer, bOnlyOnce As Boolean
+        Dim iFirstHand As Integer, iSecondHand As Integer, bOnlyOnce As Boolean
         Dim sStringMain As String = " "
         Dim iReadFromFile As Integer, sFullData As String, iFileLength As Integer
         Dim bTraceDBG As Boolean = 0, sMessageToUser As String
@@ -91,8 +91,6 @@ L0:
         bOnlyOnce = True
 
         On Error GoTo L0
-        iTestDollar = 0
-        iTestEastWest = 0
         sMessageToUser = " before file read"
         iReadFromFile = FreeFile()
         iFileLength = FileLen(sOpenfile)
@@ -129,19 +127,17 @@ L0:
                 ' the second. Example: "g" is 6, so hands 2 and 3. Hand n goes to mCards index n -
                 ' 1.
                 iBoardNoDLM = (Asc(Mid(sLowDeals(kkDeal), iCnt, 1)) - 97)
-                iNorthSouth = 1 + (iBoardNoDLM \ 4)
-                iTestDollar += iNorthSouth
-                iEastWest = 1 + (iBoardNoDLM Mod 4)
-                iTestEastWest += iEastWest
+                iFirstHand = 1 + (iBoardNoDLM \ 4)
+                iSecondHand = 1 + (iBoardNoDLM Mod 4)
                 If iCnt = 1 Then
                     ' Put the two hand digits at positions 2*(iCnt-1) and 2*(iCnt-1)+1 of the
                     ' 52-character string. The first and last letters need their own branch
                     ' because only one side of the string is kept.
-                    Bernasconi = iNorthSouth.ToString & iEastWest.ToString & Bernasconi.Substring(iCnt * 2, 52 - iCnt * 2)
+                    Bernasconi = iFirstHand.ToString & iSecondHand.ToString & Bernasconi.Substring(iCnt * 2, 52 - iCnt * 2)
                 ElseIf iCnt = 26 Then
-                    Bernasconi = Bernasconi.Substring(0, (iCnt - 1) * 2) & iNorthSouth.ToString & iEastWest.ToString
+                    Bernasconi = Bernasconi.Substring(0, (iCnt - 1) * 2) & iFirstHand.ToString & iSecondHand.ToString
                 Else
-                    Bernasconi = Bernasconi.Substring(0, (iCnt - 1) * 2) & iNorthSouth.ToString & iEastWest.ToString & Bernasconi.Substring(iCnt * 2, 52 - iCnt * 2)
+                    Bernasconi = Bernasconi.Substring(0, (iCnt - 1) * 2) & iFirstHand.ToString & iSecondHand.ToString & Bernasconi.Substring(iCnt * 2, 52 - iCnt * 2)
                 End If
                 Debug.WriteLineIf(bTraceDBG, Bernasconi & "<--" & iCnt.ToString)
             Next iCnt
