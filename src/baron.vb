@@ -486,8 +486,8 @@ err_handler:
 
     Function fCommonSave(sExt As Object) As Boolean
         fCommonSave = True   'This may fail which is a good thing, no conversion possible
-        Dim zzz As Boolean = True, ii As Integer, jj As Integer, sFN As String
-        Debug.WriteLineIf(zzz, "Number is dealnumber not index number, info in fCommonSave")
+        Dim bDBG As Boolean = True, ii As Integer, jj As Integer, sFN As String
+        Debug.WriteLineIf(bDBG, "Number is dealnumber not index number, info in fCommonSave")
         Debug.WriteLineIf(True, "mcards dimension " & mCards.GetUpperBound(2).ToString & " fCommonSave start")
         ' Walks all 192 slots and skips the empty ones. Deal numbers are one-based and padded to
         ' three digits, so index 6 prints "007".
@@ -502,7 +502,7 @@ err_handler:
                 sFN = jj.ToString
             End If
             sFN &= "  "
-            Debug.WriteLineIf(zzz, sFN & sDealInPBNformat(ii))
+            Debug.WriteLineIf(bDBG, sFN & sDealInPBNformat(ii))
         Next
         ' Entries in sMyTypes are separated by semicolons and matched case-insensitively. Unknown
         ' entries are ignored, and a repeated entry saves that format again. As in the branch
@@ -534,30 +534,30 @@ err_handler:
                 End Select
             Next
         Else
-            Debug.WriteLineIf(zzz, " before ppl")
+            Debug.WriteLineIf(bDBG, " before ppl")
             ' Without a chosen list, every format except the source's is written, in the order
             ' PPL, DLM, LIN, TXT, PBN.
             If sExt <> "PPL" Then
                 If System.IO.File.Exists(sBaronSave) Then Kill(sBaronSave)
                 fCommonSave = fCommonSave And fSaveBaron(sBaronSave)   'Bridge Baron PPL file
             End If
-            Debug.WriteLineIf(zzz, " before dlm")
+            Debug.WriteLineIf(bDBG, " before dlm")
             If sExt <> "DLM" Then
                 If System.IO.File.Exists(sDLMsave) Then Kill(sDLMsave)
                 fCommonSave = fCommonSave And fSaveToDLM(sDLMsave, 1, iDealCountInFile, 13, False)
             End If
-            Debug.WriteLineIf(zzz, " before lin")
+            Debug.WriteLineIf(bDBG, " before lin")
             If sExt <> "LIN" Then
                 If System.IO.File.Exists(sLINsave) Then Kill(sLINsave)
                 fCommonSave = fCommonSave And fSaveLIN(sLINsave, 1, False)
             End If
-            Debug.WriteLineIf(zzz, " before txt")
+            Debug.WriteLineIf(bDBG, " before txt")
             If sExt <> "TXT" Then
                 If System.IO.File.Exists(sDeepFinesseSave) Then Kill(sDeepFinesseSave)
                 fCommonSave = fCommonSave And fSaveDeepFinesse(sDeepFinesseSave, True)
             End If
             Debug.WriteLineIf(True, "mcards dimension " & mCards.GetUpperBound(2).ToString & " fCommonSave end")
-            Debug.WriteLineIf(zzz, " before pbn")
+            Debug.WriteLineIf(bDBG, " before pbn")
             If sExt <> "PBN" Then
                 If System.IO.File.Exists(sPBNsave) Then Kill(sPBNsave)
                 fCommonSave = fCommonSave And fSaveSimplePBN(sPBNsave, 13, False)   'pbn file
