@@ -101,10 +101,10 @@ errhandler:
     'new 22mar2014
     Public Function fSaveLIN(ByVal sSaveFile As String, ByVal iIndextoText As Integer, ByVal bDBG As Boolean) As Boolean
         Dim ii As Integer
-        Dim sFirstPartOfParenthes As String = ""
+        Dim sDealerDigit As String = ""
         Dim sScPart As String
         Dim sBDB As String
-        Dim sGoIntoParentheses As String
+        Dim sLinText As String
         Dim lfreefilesav As Integer
         Dim sVuln As String = ""
         Dim sDkp As String
@@ -117,24 +117,24 @@ errhandler:
         ' whole path is used.
         sDkp = sPublicInputFileNameWithPathAndExtension.Substring(bpt, sPublicInputFileNameWithPathAndExtension.Length - bpt)
 
-        sGoIntoParentheses = "at" & _
+        sLinText = "at" & _
                              "|" & _
                "VELTAZO's deal converter program. " & _
                " Program version " & _
                baron.sVersion & vbCrLf
 
-        sGoIntoParentheses = sGoIntoParentheses & "Unlike PBN (Portable bridge Notation) BBO LIN has no public specificationa available. "
-        sGoIntoParentheses = sGoIntoParentheses & "But the LIN-file can be read by an ordinary editor. Thus you can guess a lot but not be really sure. "
-        sGoIntoParentheses = sGoIntoParentheses & "I believe that deal information is correctly converted from the source program. It is assumed that "
-        sGoIntoParentheses = sGoIntoParentheses & "the first deal has number 1 and that dealer and vulnerability follow the standard "
-        sGoIntoParentheses = sGoIntoParentheses & "(2007 LAWS OF DUPLICATE BRIDGE, §2) Only deal info is converted to lin-format by this program from file: "
-        sGoIntoParentheses = sGoIntoParentheses & sDkp & " at " & CStr(Now) & ". Original file from " & baron.sFromProgram & ". "
+        sLinText = sLinText & "Unlike PBN (Portable bridge Notation) BBO LIN has no public specificationa available. "
+        sLinText = sLinText & "But the LIN-file can be read by an ordinary editor. Thus you can guess a lot but not be really sure. "
+        sLinText = sLinText & "I believe that deal information is correctly converted from the source program. It is assumed that "
+        sLinText = sLinText & "the first deal has number 1 and that dealer and vulnerability follow the standard "
+        sLinText = sLinText & "(2007 LAWS OF DUPLICATE BRIDGE, §2) Only deal info is converted to lin-format by this program from file: "
+        sLinText = sLinText & sDkp & " at " & CStr(Now) & ". Original file from " & baron.sFromProgram & ". "
 
-        sGoIntoParentheses = sGoIntoParentheses & "Program copyright " & "2015" & "; Pat Example, Sampletown " & vbCrLf & vbCrLf
-        sGoIntoParentheses = sGoIntoParentheses & "Press right arrow below on this window to show the first deal!|pg| " & vbCrLf
-        sGoIntoParentheses = sGoIntoParentheses & _
+        sLinText = sLinText & "Program copyright " & "2015" & "; Pat Example, Sampletown " & vbCrLf & vbCrLf
+        sLinText = sLinText & "Press right arrow below on this window to show the first deal!|pg| " & vbCrLf
+        sLinText = sLinText & _
                            "|st||sk|" & "a|pn|No S Name, No W Name, No N Name, No E Name|st| " & vbCrLf
-        sGoIntoParentheses = sGoIntoParentheses & "|nt|Click arrow again for next deal! " & vbCrLf
+        sLinText = sLinText & "|nt|Click arrow again for next deal! " & vbCrLf
 
         Dim iWe As Integer
         Dim iBpart As Integer
@@ -144,13 +144,13 @@ errhandler:
             iBpart = ii Mod 4
             Select Case iBpart
                 Case 0
-                    sFirstPartOfParenthes = "3"
+                    sDealerDigit = "3"
                 Case 1
-                    sFirstPartOfParenthes = "4"
+                    sDealerDigit = "4"
                 Case 2
-                    sFirstPartOfParenthes = "1"
+                    sDealerDigit = "1"
                 Case 3
-                    sFirstPartOfParenthes = "2"
+                    sDealerDigit = "2"
             End Select
             ' Vulnerability repeats every 16 boards, and the four-board group index shifts the
             ' 0..3 cycle. Board 1 (ii 0) gives 0 "o", board 5 (ii 4) gives (1+4) Mod 4 = 1 "n",
@@ -178,7 +178,7 @@ errhandler:
             sScPart = sScPart & "S" & mCards(1, 0, ii) & "H" & mCards(1, 1, ii) & "D" & mCards(1, 2, ii) & "C" & mCards(1, 3, ii)
             ' "|mb|1C" is a fixed placeholder; only the cards, dealer and vulnerability carry deal
             ' data.
-            sGoIntoParentheses = sGoIntoParentheses & "|md|" & sFirstPartOfParenthes & sScPart & "|rh||ah|" & "Board " & sBDB & "|sv|" & sVuln & "|mb|1C|pg|" & vbCrLf & "|nt|Click arrow again for next deal! " & vbCrLf
+            sLinText = sLinText & "|md|" & sDealerDigit & sScPart & "|rh||ah|" & "Board " & sBDB & "|sv|" & sVuln & "|mb|1C|pg|" & vbCrLf & "|nt|Click arrow again for next deal! " & vbCrLf
         Next ii
         lfreefilesav = FreeFile()
         ' Any existing file at the target path is deleted before writing.
@@ -187,7 +187,7 @@ errhandler:
         End If
 
         FileOpen(lfreefilesav, sSaveFile, OpenMode.Output, , OpenShare.Default)
-        PrintLine(lfreefilesav, sGoIntoParentheses)
+        PrintLine(lfreefilesav, sLinText)
         FileClose(lfreefilesav)
         fSaveLIN = True
         Debug.WriteLineIf(True, "mcards dimension " & Declarations.mCards.GetUpperBound(2).ToString & " fSaveLin")
